@@ -9,6 +9,7 @@ Module MTimeCheck
     Private Declare Function sShowCountDownDialog Lib "btm64si.dll" (ByVal szProgramID As String, ByVal sMode As String) As Boolean
     Private Declare Function swRegularLicenseCheck2 Lib "btm64si.dll" (ByVal szProgramID As String) As Boolean
     Private Declare Function sEnviromentInitialize Lib "btm64si.dll" (ByVal szProgramID As String, ByVal szTrialOnly As String, ByVal szTarget As String, ByVal szUseDay As String) As Boolean
+    Private Declare Function sReturnLicense Lib "btm64si.dll" (ByVal szProgramID As String) As Boolean
 
     Public Const PROGRAM_ID As String = "BTKIT0010100SWCK2010"
     Public ReadOnly DefautDate As Date = CDate("2010/03/01")
@@ -98,6 +99,33 @@ Module MTimeCheck
             End If
         End Try
     End Function
+
+    '-------------------------------------------------------------------------------
+    ' 機能      : 残期間表示
+    '-------------------------------------------------------------------------------
+    Public Sub Lkcheck()
+        Try
+            If GarroVik.MTimeCheck.sShowCountDownDialog(GarroVik.MTimeCheck.PROGRAM_ID, "0") Then
+                Exit Sub
+            End If
+        Catch ex As Exception
+        End Try
+        MsgBox("ライセンスの取得ができないため実行できません。", vbExclamation, "ＣＡＤ便利ツール")
+    End Sub
+
+    '-------------------------------------------------------------------------------
+    ' 機能      : ライセンス返却
+    '-------------------------------------------------------------------------------
+    Public Sub Henkyaku()
+        Try
+            If GarroVik.MTimeCheck.sReturnLicense(GarroVik.MTimeCheck.PROGRAM_ID) Then
+                MsgBox("ライセンスを返却しました。", vbInformation, "ＣＡＤ便利ツール")
+                Exit Sub
+            End If
+        Catch ex As Exception
+        End Try
+        MsgBox("ライセンスの取得ができないため実行できません。", vbExclamation, "ＣＡＤ便利ツール")
+    End Sub
 
     Private Function NeedShowCountDown(ByVal lastCheckdate As Date) As Boolean
         ' Days are counted from midnight of the stamp's date. A stamp at 23:59 and a check at

@@ -12,6 +12,7 @@ Imports System.IO
 Module Module_SW
     Public swApplication As SldWorks
     Public G_SWVER As Double
+    Public g_AddinMenuSW As Integer
 
     ''' <summary>
     ''' Returns the ToolboxPart value of the file at path, or -1 when Document Manager reports an

@@ -48,6 +48,26 @@ Partial Public Class SwAddin
 #End Region
 
 #Region "Attach/Detach Event Handlers"
+    ' Each handler is made once, so that RemoveHandler is given the delegate that AddHandler was.
+    Dim activeDocChangeHandler As DSldWorksEvents_ActiveDocChangeNotifyEventHandler = AddressOf SldWorks_ActiveDocChangeNotify
+    Dim documentLoadHandler As DSldWorksEvents_DocumentLoadNotify2EventHandler = AddressOf SldWorks_DocumentLoadNotify2
+    Dim fileNewHandler As DSldWorksEvents_FileNewNotify2EventHandler = AddressOf SldWorks_FileNewNotify2
+    Dim activeModelDocChangeHandler As DSldWorksEvents_ActiveModelDocChangeNotifyEventHandler = AddressOf SldWorks_ActiveModelDocChangeNotify
+
+    Sub AttachSWEvents()
+        AddHandler iSwApp.ActiveDocChangeNotify, activeDocChangeHandler
+        AddHandler iSwApp.DocumentLoadNotify2, documentLoadHandler
+        AddHandler iSwApp.FileNewNotify2, fileNewHandler
+        AddHandler iSwApp.ActiveModelDocChangeNotify, activeModelDocChangeHandler
+    End Sub
+
+    Sub DetachSWEvents()
+        RemoveHandler iSwApp.ActiveDocChangeNotify, activeDocChangeHandler
+        RemoveHandler iSwApp.DocumentLoadNotify2, documentLoadHandler
+        RemoveHandler iSwApp.FileNewNotify2, fileNewHandler
+        RemoveHandler iSwApp.ActiveModelDocChangeNotify, activeModelDocChangeHandler
+    End Sub
+
     ''' <summary>
     ''' Application events are hooked first, then documents that were already open when the add-in
     ''' connected.
