@@ -44,6 +44,15 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Sub HoleCheckFollowsComponentTransformsAnd3DSketchHoles()
+        Dim doc As ModelDoc2 = Nothing
+        Dim form As Form_BoltType = ShowForm("turned.sldasm", doc)
+        Assert.Empty(Messages(AddressOf form.Button4.PerformClick))
+        Assert.Equal({"1|JIS B 1180 - M8 x 25-1|JIS|M8 x 1.25|JIS|M10", "2|JIS B 1180 - M10 x 30-1|JIS|M10 x 1.5|JIS|M8"}, Rows(form))
+        form.Close()
+    End Sub
+
+    <Fact>
     Sub CloseButtonClosesTheForm()
         Dim doc As ModelDoc2 = Nothing
         Dim form As Form_BoltType = ShowForm("sample.sldasm", doc)
