@@ -9,6 +9,7 @@ Module MTimeCheck
     Private Declare Function sShowCountDownDialog Lib "btm64si.dll" (ByVal szProgramID As String, ByVal sMode As String) As Boolean
     Private Declare Function swRegularLicenseCheck2 Lib "btm64si.dll" (ByVal szProgramID As String) As Boolean
     Private Declare Function sEnviromentInitialize Lib "btm64si.dll" (ByVal szProgramID As String, ByVal szTrialOnly As String, ByVal szTarget As String, ByVal szUseDay As String) As Boolean
+    ' Returns this program's licence. The first commit does not name this entry, so its name here is assumed.
     Private Declare Function sReturnLicense Lib "btm64si.dll" (ByVal szProgramID As String) As Boolean
 
     Public Const PROGRAM_ID As String = "BTKIT0010100SWCK2010"
@@ -109,6 +110,7 @@ Module MTimeCheck
                 Exit Sub
             End If
         Catch ex As Exception
+            ' The library can't be reached, which the user is told below.
         End Try
         MsgBox("ライセンスの取得ができないため実行できません。", vbExclamation, "ＣＡＤ便利ツール")
     End Sub
@@ -123,6 +125,7 @@ Module MTimeCheck
                 Exit Sub
             End If
         Catch ex As Exception
+            ' The library can't be reached, which the user is told below.
         End Try
         MsgBox("ライセンスの取得ができないため実行できません。", vbExclamation, "ＣＡＤ便利ツール")
     End Sub

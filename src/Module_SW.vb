@@ -12,6 +12,7 @@ Imports System.IO
 Module Module_SW
     Public swApplication As SldWorks
     Public G_SWVER As Double
+    ' 1 when ConnectToSW added the collection-kit menus, so that DisconnectFromSW removes them.
     Public g_AddinMenuSW As Integer
 
     ''' <summary>
