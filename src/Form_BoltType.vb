@@ -386,7 +386,11 @@ Public Class Form_BoltType
         Next
 
         ' intBoltCount is reused here for the number of non-bolt components.
-        intBoltCount = oComps2.Length
+        If oComps2 Is Nothing Then
+            intBoltCount = 0
+        Else
+            intBoltCount = oComps2.Length
+        End If
         For i = 0 To intBoltCount - 1
             oCom = oComps2(i)
             strName = oCom.Name2

@@ -53,6 +53,15 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Sub HoleCheckFindsNoTappedHoleWhenItsPartIsHidden()
+        Dim doc As ModelDoc2 = Nothing
+        Dim form As Form_BoltType = ShowForm("hidden.sldasm", doc)
+        Assert.Equal({"ネジ穴を認識できません"}, Messages(AddressOf form.Button4.PerformClick))
+        Assert.Empty(Rows(form))
+        form.Close()
+    End Sub
+
+    <Fact>
     Sub CloseButtonClosesTheForm()
         Dim doc As ModelDoc2 = Nothing
         Dim form As Form_BoltType = ShowForm("sample.sldasm", doc)
