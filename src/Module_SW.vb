@@ -300,7 +300,7 @@ Module Module_SW
                                 If fType = "ProfileFeature" Then
                                     swSketch = ExFt.GetSpecificFeature2
                                     swXform = swSketch.ModelToSketchTransform
-                                    swXform.Inverse()
+                                    swXform = swXform.Inverse()
 
                                     pData = swXform.ArrayData
                                     ' Takes the sketch normal (0,0,1) and maps it to model space
@@ -488,7 +488,7 @@ Module Module_SW
                                         ' Points in a 2D sketch are stored in sketch space. They
                                         ' are moved to model space with the inverse of
                                         ' ModelToSketchTransform, and the direction is taken from
-                                        ' the normal of the sketch's reference face.
+                                        ' the normal of the sketch's reference face or plane.
                                         If swSketch.Is3D() = False Then
                                             swXform = swSketch.ModelToSketchTransform
                                             swXform = swXform.Inverse()
@@ -510,6 +510,9 @@ Module Module_SW
                                                 face_y = NormalVector(1)
                                                 face_z = NormalVector(2)
 
+                                            Else
+                                                res = SetMatrixVec(0, 0, 1, pData)
+                                                face_x = res(0) : face_y = res(1) : face_z = res(2)
                                             End If
                                             xVec = face_x : yVec = face_y : zVec = face_z
                                         Else
@@ -693,6 +696,9 @@ Module Module_SW
                                             face_y = NormalVector(1)
                                             face_z = NormalVector(2)
 
+                                        Else
+                                            res = SetMatrixVec(0, 0, 1, pData)
+                                            face_x = res(0) : face_y = res(1) : face_z = res(2)
                                         End If
                                         xVec = face_x : yVec = face_y : zVec = face_z
                                     Else

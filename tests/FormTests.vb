@@ -53,6 +53,16 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Sub HoleCheckTakesDirectionsFromDatumPlanesAndTiltedSketches()
+        Dim doc As ModelDoc2 = Nothing
+        Dim form As Form_BoltType = ShowForm("datum.sldasm", doc)
+        Assert.Empty(Messages(AddressOf form.Button4.PerformClick))
+        Assert.Equal({"1|JIS B 1180 - M8 x 25-1|JIS|M8 x 1.25|JIS|M10", "2|JIS B 1180 - M8 x 25-2|JIS|M8 x 1.25|JIS|M10",
+                      "3|JIS B 1180 - M10 x 30-1|JIS|M10 x 1.5|JIS|M8"}, Rows(form))
+        form.Close()
+    End Sub
+
+    <Fact>
     Sub HoleCheckFindsNoTappedHoleWhenItsPartIsHidden()
         Dim doc As ModelDoc2 = Nothing
         Dim form As Form_BoltType = ShowForm("hidden.sldasm", doc)
