@@ -133,6 +133,8 @@ Public Class Form_BoltType
 
         'コンポーネント →ボルト以外
         oComps2 = GetNotTool(oComps)
+        ' With no such component the list is empty, so the assembly's own holes are still read.
+        If oComps2 Is Nothing Then oComps2 = New Object() {}
         If Not (oComps2 Is Nothing) Then
             intcount = oComps2.Length - 1
             k = 0
