@@ -62,6 +62,7 @@ Module Module_SW
         swDoc = swDocMgr.GetDocument(path, CInt(partType), True, errors)
         If errors = SwDmDocumentOpenError.swDmDocumentOpenErrorNone Then
             ToolboxPartType = swDoc.ToolboxPart
+            swDoc.CloseDoc()
             Return ToolboxPartType
         Else
             Return -1

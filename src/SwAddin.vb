@@ -200,12 +200,14 @@ Partial Public Class SwAddin
         regKey.SetValue(Nothing, 0)
         regKey.SetValue("Description", addinattr.Description)
         regKey.SetValue("Title", addinattr.Title)
+        regKey.Close()
 
 
         keyname = "Software\SolidWorks\AddInsStartup\{" & guid & "}"
 
         regKey = hkcu.CreateSubKey(keyname)
         regKey.SetValue(Nothing, addinattr.LoadAtStartup, RegistryValueKind.DWord)
+        regKey.Close()
 
 
     End Sub

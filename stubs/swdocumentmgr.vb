@@ -52,6 +52,10 @@ Namespace SolidWorks.Interop.swdocumentmgr
 
     Public Class SwDMDocument
         Public Property ToolboxPart As SwDmToolboxPartType
+
+        ''' <summary>GetDocument read the file whole, so nothing is left open to release.</summary>
+        Public Sub CloseDoc()
+        End Sub
     End Class
 
 End Namespace
