@@ -19,12 +19,12 @@ Public Class Form_BoltType
         'ボルト認識確認
         Dim i, intRet, intBoltCount As Integer
         Dim oComps As Object
-        Dim strConfig, strName, strSize As String
+        Dim strConfig, strName, strStandard As String
         Dim strData() As String = Nothing
         Dim oBolts() As Object = Nothing
         Dim oCom As Component2
         Dim oPartDoc As PartDoc
-        Dim oCustProp() As Object
+        Dim oToolBolts() As Object
 
         Dim oDoc As ModelDoc2
         Dim oAssy As AssemblyDoc
@@ -44,16 +44,16 @@ Public Class Form_BoltType
         oComps = oAssy.GetComponents(False)
 
         ' Returns Nothing when no component is a catalogue bolt.
-        oCustProp = GetToolBolt(oComps)
-        If Not (oCustProp Is Nothing) Then
-            intBoltCount = oCustProp.Length
+        oToolBolts = GetToolBolt(oComps)
+        If Not (oToolBolts Is Nothing) Then
+            intBoltCount = oToolBolts.Length
             intRet = 0
             For i = 0 To intBoltCount - 1
-                oCom = oCustProp(i)
+                oCom = oToolBolts(i)
                 strName = oCom.Name2
                 If CktoDoComp(oCom) = True Then
-                    strSize = GetBtype(strName)
-                    If strSize = "JIS" Or strSize = "ISO" Then
+                    strStandard = GetBtype(strName)
+                    If strStandard = "JIS" Or strStandard = "ISO" Then
                         strConfig = oCom.ReferencedConfiguration
                         ' A configuration name is accepted only when it has an "M" after its first
                         ' character. A name with no "M", or one that starts with "M", is skipped.
@@ -69,7 +69,7 @@ Public Class Form_BoltType
                                     ReDim Preserve oBolts(intRet)
                                     strData(intRet) = strName
                                     '規格 追加
-                                    strData(intRet) = strData(intRet) & vbTab & strSize
+                                    strData(intRet) = strData(intRet) & vbTab & strStandard
                                     'サイズ
                                     strConfig = oCom.ReferencedConfiguration
                                     strData(intRet) = strData(intRet) & vbTab & GetMSize(strConfig)
@@ -212,7 +212,7 @@ Public Class Form_BoltType
         Dim strDat() As String = Nothing
         Dim strRNa() As String
         Dim oPartDoc As PartDoc
-        Dim oCustProp() As Object
+        Dim oToolBolts() As Object
         Dim oNBoxVec, objP As Object
         Dim oPX As Object
         '穴
@@ -258,9 +258,9 @@ Public Class Form_BoltType
         oComps = oAssy.GetComponents(False)
 
         'トルボル
-        oCustProp = GetToolBolt(oComps)
+        oToolBolts = GetToolBolt(oComps)
         'ボルト認識
-        If oCustProp Is Nothing Then
+        If oToolBolts Is Nothing Then
             MsgBox("ボルトを認識できません")
             Me.Cursor = Cursors.Default
             oAssy = Nothing
@@ -269,12 +269,12 @@ Public Class Form_BoltType
         End If
 
         'ネジボルト
-        intBoltCount = oCustProp.Length
+        intBoltCount = oToolBolts.Length
         intRet = 0
 
         '各箇所の穴をチェック
         For i = 0 To intBoltCount - 1
-            oCom = oCustProp(i)
+            oCom = oToolBolts(i)
 
             strName = oCom.Name2
             If CktoDoComp(oCom) = True Then

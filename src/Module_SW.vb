@@ -759,7 +759,7 @@ Module Module_SW
         Dim swSketchArc As SketchArc
         Dim swSketchLine As SketchLine
         Dim swSketchPoint As SketchPoint
-        Dim swSketcj As Sketch
+        Dim swSketch As Sketch
         Dim swSketchSpline As SketchSpline
         Dim NormalVector As Object
 
@@ -790,12 +790,12 @@ Module Module_SW
                         ElseIf iType = swSketchRelationEntityTypes_e.swSketchRelationEntityType_Point Then
                             jj = jj + 1
                             swSketchPoint = swEntity
-                            swSketcj = swSketchPoint.GetSketch()
+                            swSketch = swSketchPoint.GetSketch()
                             ' GetSketchNormal always returns an array, never Nothing, so the first
                             ' point, line, arc or spline entity ends the search. This holds even
                             ' when that sketch has no face reference, in which case the elements
                             ' are empty.
-                            ArrReturn = GetSketchNormal(swapp, swSketcj)
+                            ArrReturn = GetSketchNormal(swapp, swSketch)
                             If Not ArrReturn Is Nothing Then
                                 Return ArrReturn
                             End If
@@ -804,8 +804,8 @@ Module Module_SW
                             jj = jj + 1
 
                             swSketchLine = swEntity
-                            swSketcj = swSketchLine.GetSketch()
-                            ArrReturn = GetSketchNormal(swapp, swSketcj)
+                            swSketch = swSketchLine.GetSketch()
+                            ArrReturn = GetSketchNormal(swapp, swSketch)
                             If Not ArrReturn Is Nothing Then
                                 Return ArrReturn
                             End If
@@ -813,8 +813,8 @@ Module Module_SW
                             jj = jj + 1
 
                             swSketchArc = swEntity
-                            swSketcj = swSketchArc.GetSketch()
-                            ArrReturn = GetSketchNormal(swapp, swSketcj)
+                            swSketch = swSketchArc.GetSketch()
+                            ArrReturn = GetSketchNormal(swapp, swSketch)
                             If Not ArrReturn Is Nothing Then
                                 Return ArrReturn
                             End If
@@ -823,8 +823,8 @@ Module Module_SW
                             jj = jj + 1
 
                             swSketchSpline = swEntity
-                            swSketcj = swSketchSpline.GetSketch()
-                            ArrReturn = GetSketchNormal(swapp, swSketcj)
+                            swSketch = swSketchSpline.GetSketch()
+                            ArrReturn = GetSketchNormal(swapp, swSketch)
                             If Not ArrReturn Is Nothing Then
                                 Return ArrReturn
                             End If

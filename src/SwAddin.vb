@@ -242,7 +242,7 @@ Partial Public Class SwAddin
         Dim MenuCount As Integer
         Dim MenuItem As Object
         Dim regKey As Microsoft.Win32.RegistryKey
-        Dim timeStr As String
+        Dim regValue As String
         '//2010.02.25 保留中処理スルー
         Dim lastdate As DateTime = "2010/03/01"
         iSwApp = CType(ThisSW, SldWorks)
@@ -334,10 +334,10 @@ Partial Public Class SwAddin
         regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\CKIT\" & GarroVik.MTimeCheck.PROGRAM_ID, True)
         ' The key exists at this point, because LicCheck returns True only after opening or
         ' creating it.
-        timeStr = CStr(regKey.GetValue("08", ""))
+        regValue = CStr(regKey.GetValue("08", ""))
         ' 08 stores this tool's name and DLL path, and it is written only when the stored text
         ' differs.
-        If timeStr <> ("ボルト径チェック," & My.Application.Info.DirectoryPath & "\GarroVik.dll") Then
+        If regValue <> ("ボルト径チェック," & My.Application.Info.DirectoryPath & "\GarroVik.dll") Then
             regKey.SetValue("08", ("ボルト径チェック," & My.Application.Info.DirectoryPath & "\GarroVik.dll"))
         End If
 
@@ -358,11 +358,11 @@ Partial Public Class SwAddin
             Next Index1
         End If
         If g_AddinMenuSW = 1 Then
-            timeStr = CStr(regKey.GetValue("06", ""))
-            If timeStr = "" Then
+            regValue = CStr(regKey.GetValue("06", ""))
+            If regValue = "" Then
                 iSwApp.AddMenuItem3(swDocumentTypes_e.swDocNONE, addinID, "ライセンス返却@ｺﾚｸｼｮﾝｷｯﾄ", -1, "PririmexLHenkyaku", "", "コレクションキットツール", "")
                 iSwApp.AddMenuItem3(swDocumentTypes_e.swDocNONE, addinID, "残期間表示@ｺﾚｸｼｮﾝｷｯﾄ", -1, "PririmexLkcheck", "", "コレクションキットツール", "")
-            ElseIf Dir(timeStr & "\PririmexSWCKit.dll", vbNormal) = "" Then
+            ElseIf Dir(regValue & "\PririmexSWCKit.dll", vbNormal) = "" Then
                 iSwApp.AddMenuItem3(swDocumentTypes_e.swDocNONE, addinID, "ライセンス返却@ｺﾚｸｼｮﾝｷｯﾄ", -1, "PririmexLHenkyaku", "", "コレクションキットツール", "")
                 iSwApp.AddMenuItem3(swDocumentTypes_e.swDocNONE, addinID, "残期間表示@ｺﾚｸｼｮﾝｷｯﾄ", -1, "PririmexLkcheck", "", "コレクションキットツール", "")
             Else
@@ -380,7 +380,7 @@ Partial Public Class SwAddin
     Public Function DisconnectFromSW() As Boolean Implements SolidWorks.Interop.swpublished.SwAddin.DisconnectFromSW
 
         Dim regKey As Microsoft.Win32.RegistryKey
-        Dim timeStr As String
+        Dim regValue As String
 
         'ﾒﾆｭｰ削除
         ' ●●ツール
@@ -393,11 +393,11 @@ Partial Public Class SwAddin
         '-------------------------------------------------------------------------------
         If g_AddinMenuSW = 1 Then
             regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\CKIT\" & GarroVik.MTimeCheck.PROGRAM_ID, True)
-            timeStr = CStr(regKey.GetValue("06", ""))
-            If timeStr <> "" Then
+            regValue = CStr(regKey.GetValue("06", ""))
+            If regValue <> "" Then
                 ' This is the same 06 test as at connect. If the DLL is present, the method
                 ' returns True at once, without removing the entries or detaching event handlers.
-                If Dir(timeStr & "\PririmexSWCKit.dll", vbNormal) <> "" Then
+                If Dir(regValue & "\PririmexSWCKit.dll", vbNormal) <> "" Then
                     g_AddinMenuSW = 0   'スプリクトから支持があることを確認
                     DisconnectFromSW = True
                     Exit Function
@@ -426,9 +426,9 @@ Partial Public Class SwAddin
     Sub BoltCkType()
         Dim swModelDoc As ModelDoc2
 
-        Dim TESTFORM As Form_BoltType
+        Dim boltTypeForm As Form_BoltType
         Dim LicStatus As Boolean
-        Dim lxlRes As Object
+        Dim msgResult As Object
         Dim longstatus As Long
 
         ' The license is checked on every run in non-boot mode, so the 30-second refusal does not
@@ -448,16 +448,16 @@ Partial Public Class SwAddin
         ' Lightweight components are resolved before the form opens, and declining exits without
         ' opening the form.
         If CObj(swModelDoc).GetLightWeightComponentCount > 0 Then
-            lxlRes = MsgBox("対象アセンブリはライトウェイト構成部品を含んでいます。解除して処理を続行しますか？", MsgBoxStyle.YesNo, "解除確認")
+            msgResult = MsgBox("対象アセンブリはライトウェイト構成部品を含んでいます。解除して処理を続行しますか？", MsgBoxStyle.YesNo, "解除確認")
 
-            If lxlRes <> vbYes Then
+            If msgResult <> vbYes Then
                 Exit Sub
             Else
                 longstatus = CObj(swModelDoc).ResolveAllLightWeightComponents(False)
             End If
         End If
-        TESTFORM = New Form_BoltType()
-        TESTFORM.ShowDialog()
+        boltTypeForm = New Form_BoltType()
+        boltTypeForm.ShowDialog()
 
     End Sub
 
