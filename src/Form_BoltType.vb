@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Math
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
+Imports SolidWorks.Interop.swdocumentmgr
 Public Class Form_BoltType
 
     Private Sub Form_BoltType_Load(ByVal sender As System.Object, _
@@ -691,7 +692,7 @@ Public Class Form_BoltType
                 strPathName = oCom.GetPathName()
 
                 intFlg = CkToolPart(strPathName)
-                If intFlg = 1 Or intFlg = 2 Then
+                If intFlg = SwDmToolboxPartType.swDmToolboxStandardPart Or intFlg = SwDmToolboxPartType.swDmToolboxCopiedPart Then
                     ReDim Preserve oCProp(k)
                     oCProp(k) = oCom
                     k = k + 1
@@ -724,7 +725,7 @@ Public Class Form_BoltType
                 strPathName = oCom.GetPathName()
 
                 intFlg = CkToolPart(strPathName)
-                If intFlg = 0 Then
+                If intFlg = SwDmToolboxPartType.swDmNotAToolboxPart Then
                     If CktoDoComp(oCom) = True Then
                         ReDim Preserve oC(k)
                         oC(k) = oCom

@@ -244,7 +244,7 @@ Partial Public Class SwAddin
         Dim regKey As Microsoft.Win32.RegistryKey
         Dim regValue As String
         '//2010.02.25 保留中処理スルー
-        Dim lastdate As DateTime = "2010/03/01"
+        Dim lastdate As DateTime = GarroVik.MTimeCheck.DefautDate
         iSwApp = CType(ThisSW, SldWorks)
         swApplication = CType(ThisSW, SldWorks)
         addinID = Cookie
