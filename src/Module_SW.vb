@@ -24,9 +24,6 @@ Module Module_SW
         Dim ext As String
         Dim partType As Long
         Dim errors As Long
-        Dim longstatus As Integer
-        Dim longwarnings As Integer
-        Dim ckpath As Boolean
         Dim swDocMgr As SwDMApplication
         Dim swDoc As SwDMDocument
         Dim ToolboxPartType As SwDmToolboxPartType
@@ -94,7 +91,6 @@ Module Module_SW
     Public Function GetMSize(data As String) As String
         Dim msize As String = ""
         Dim adata(), sdata() As String
-        Dim i As Integer
 
         ' Only the part between the first and second "M" is used. A lowercase "m" does not start a
         ' size.
@@ -123,7 +119,6 @@ Module Module_SW
     Public Function GetThreadSize(data As String) As String
         Dim msize As String = ""
         Dim adata(), sdata() As String
-        Dim i As Integer
 
         adata = Split(data, "M")
         If adata.Length > 1 Then
@@ -272,7 +267,6 @@ Module Module_SW
         Dim oFM As FeatureManager
         Dim swPartDoc As PartDoc
         Dim oBox As Object
-        Dim bsts As Boolean
         Dim swSketch As Sketch
         Dim swXform As MathTransform 'sketch.ModelToSketchTransform
         Dim pData As Object
@@ -353,10 +347,9 @@ Module Module_SW
         Dim pFeats = Nothing
         Dim fName As String
         Dim fType As String
-        Dim bsts As Boolean
         Dim ft As Feature
         Dim oFM As FeatureManager
-        Dim sName, stype, strData As String
+        Dim strData As String
         Dim Msize As Double
 
         oFM = oDoc.FeatureManager
@@ -418,11 +411,10 @@ Module Module_SW
         Dim pFeats = Nothing
         Dim fName As String
         Dim fType As String
-        Dim bsts As Boolean
         Dim ft As Feature
         Dim oFM As FeatureManager
         Dim swWHoleFeatData As WizardHoleFeatureData2
-        Dim sName, stype, strData As String
+        Dim strData As String
         Dim Msize As Double
 
         Dim pSketchPoint As Object
@@ -560,13 +552,10 @@ Module Module_SW
     ''' FirstFeature/GetNextFeature and produces the same Data and owizComp layout.
     ''' </summary>
     Public Function GetHoleWiz(oComp As Component2, ByRef Data() As String, ByRef owizComp() As Object) As Integer
-        Dim n As Integer
-        Dim nFeats As Integer
         Dim Count As Integer = 0
         Dim ft As Feature
-        Dim fName As String
         Dim fType As String
-        Dim sName, stype, strData As String
+        Dim strData As String
         Dim swWHoleFeatData As WizardHoleFeatureData2
         Dim Msize As Double
 
@@ -613,16 +602,13 @@ Module Module_SW
     ''' Component version of GetAssyHWizPoint. It produces the same Data and oPointD(6, n) layout.
     ''' </summary>
     Public Function GetHWizPoint(swapp As SldWorks, oComp As Component2, ByRef Data() As String, ByRef oPointD(,) As Object) As Integer
-        Dim n As Integer
-        Dim nFeats As Integer
         Dim Count As Integer = 0
         Dim ft As Feature
         Dim fName As String
         Dim fType As String
-        Dim sName, stype, strData As String
+        Dim strData As String
         Dim swWHoleFeatData As WizardHoleFeatureData2
         Dim Msize As Double
-        Dim bsts As Boolean
         Dim pSketchPoint As Object
         Dim ii As Integer
         Dim CountxSketchPoint As Integer
@@ -746,7 +732,6 @@ Module Module_SW
     ''' </summary>
     Public Function Get3DSketchVec(swapp As SldWorks, swPoint As SketchPoint, n As Integer) As Object
         Dim nRel As Integer
-        Dim nDef As Integer
         Dim pData As Object
         Dim oData As Object
         Dim oType As Object
@@ -761,7 +746,6 @@ Module Module_SW
         Dim swSketchPoint As SketchPoint
         Dim swSketch As Sketch
         Dim swSketchSpline As SketchSpline
-        Dim NormalVector As Object
 
         pData = swPoint.GetRelations()
         nRel = swPoint.GetRelationsCount
@@ -849,9 +833,6 @@ Module Module_SW
         Dim Res(2) As Object
         Dim reftype As Integer
         Dim swRefEntity As Entity
-        Dim swFace As Face2
-        Dim swXform As MathTransform 'sketch.ModelToSketchTransform
-        Dim swMathUtil As MathUtility
 
         swRefEntity = swSketch.GetReferenceEntity(reftype)
         If reftype = 2 Then
@@ -940,7 +921,7 @@ Module Module_SW
         Dim res_dis As Double
         Dim OrgP As Object
         Dim VecP As Object
-        Dim m, n As Integer
+        Dim n As Integer
         Dim Count As Integer
         Dim xpp, ypp, zpp, dirx, diry, dirz As Double
         Dim xppt, yppt, zppt, diffMm As Double
