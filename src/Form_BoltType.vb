@@ -206,8 +206,6 @@ Public Class Form_BoltType
         Dim strDat2() As String
         Dim oCom As Component2
         Dim oSelComp As Object
-        '比較用
-        Dim lenExt, lenInt, mmExt, mmInt, sX, sY, sZ As Double
         Dim oBoltPoint() As Object = Nothing
         Dim oBoltsSize() As Object = Nothing
         Dim strDat() As String = Nothing
@@ -336,14 +334,6 @@ Public Class Form_BoltType
 
                                     'ボルトサイズ
                                     oBoltsSize(intRet) = objP
-
-                                    sX = objP(0)
-                                    sY = objP(1)
-                                    sZ = objP(2)
-                                    mmExt = objP(3)
-                                    mmInt = objP(4)
-                                    lenExt = objP(5)
-                                    lenInt = objP(6)
 
                                     strDat(intRet) = strName
                                     strDat(intRet) = strDat(intRet) & vbTab & strBName
@@ -552,7 +542,6 @@ Public Class Form_BoltType
     ''' </summary>
     Private Function GetParentBox(ByVal swapp As SldWorks, ByVal swComp As Component2, ByVal oBox As Object) As Object
         Dim pComp As Component2
-        Dim sName As String
         Dim oBL As Object = Nothing
         Dim swXform As MathTransform
         Dim swMathUtil As MathUtility
@@ -568,7 +557,6 @@ Public Class Form_BoltType
         Else
             pComp = swComp.GetParent()
 
-            sName = pComp.Name2
             swXform = pComp.Transform2
             objT = swXform.ArrayData
 
@@ -587,15 +575,12 @@ Public Class Form_BoltType
         Dim swXform As MathTransform
         Dim swMathUtil As MathUtility
         Dim i, intT As Integer
-        Dim strN As String
         Dim x As Double
-        Dim oT, objP As Object
-        Dim oret(2) As Object
+        Dim oT As Object
 
         swMathUtil = swapp.GetMathUtility
         swXform = swMathUtil.CreateTransform(Nothing)
 
-        strN = swComp.Name2
         swXform = swComp.Transform2
         'Rv配列
         oT = swXform.ArrayData
@@ -605,9 +590,7 @@ Public Class Form_BoltType
             strX = strX & vbTab & marume(x, 5).ToString
         Next
 
-        oret = SetMatrixPoint(oPointX, oPointY, oPointZ, oT)
-        objP = oret
-        GetTransPoint = objP
+        GetTransPoint = SetMatrixPoint(oPointX, oPointY, oPointZ, oT)
 
     End Function
 
@@ -616,16 +599,12 @@ Public Class Form_BoltType
         Dim swXform As MathTransform
         Dim swMathUtil As MathUtility
         Dim i, intT As Integer
-        Dim strN As String
         Dim x As Double
         Dim oT As Object
-        Dim objP As Object
-        Dim oret(2) As Object
 
         swMathUtil = swapp.GetMathUtility
         swXform = swMathUtil.CreateTransform(Nothing)
 
-        strN = swComp.Name2
         swXform = swComp.Transform2
         'Rv配列
         oT = swXform.ArrayData
@@ -635,9 +614,7 @@ Public Class Form_BoltType
             strX = strX & vbTab & marume(x, 5).ToString
         Next
 
-        oret = SetMatrixVec(oPointX, oPointY, oPointZ, oT)
-        objP = oret
-        GetTransVec = objP
+        GetTransVec = SetMatrixVec(oPointX, oPointY, oPointZ, oT)
 
     End Function
 
@@ -647,7 +624,6 @@ Public Class Form_BoltType
     ''' </summary>
     Private Function GetParentPoint(ByVal swapp As SldWorks, ByVal swComp As Component2, ByVal oPoint As Object) As Object
         Dim pComp As Component2
-        Dim sName As String
         Dim oBL As Object = Nothing
         Dim swXform As MathTransform
         Dim swMathUtil As MathUtility
@@ -662,7 +638,6 @@ Public Class Form_BoltType
         Else
             pComp = swComp.GetParent()
 
-            sName = pComp.Name2
             swXform = pComp.Transform2
             swXform = swXform.Inverse
 
@@ -679,16 +654,13 @@ Public Class Form_BoltType
         Dim j, i, k, intFlg As Integer
         Dim oCom As Component2
         Dim oCProp() As Object = Nothing
-        Dim strName, strConfigName, strPathName As String
+        Dim strPathName As String
 
         If Not (oComps Is Nothing) Then
             k = 0
             j = oComps.length
             For i = 0 To j - 1
                 oCom = oComps(i)
-                '構成部品名
-                strName = oCom.Name2
-                strConfigName = oCom.ReferencedConfiguration
                 strPathName = oCom.GetPathName()
 
                 intFlg = CkToolPart(strPathName)
@@ -712,16 +684,13 @@ Public Class Form_BoltType
         Dim j, i, k, intFlg As Integer
         Dim oCom As Component2
         Dim oC() As Object = Nothing
-        Dim strName, strConfigName, strPathName As String
+        Dim strPathName As String
 
         If Not (oComps Is Nothing) Then
             k = 0
             j = oComps.length
             For i = 0 To j - 1
                 oCom = oComps(i)
-                '構成部品名
-                strName = oCom.Name2
-                strConfigName = oCom.ReferencedConfiguration
                 strPathName = oCom.GetPathName()
 
                 intFlg = CkToolPart(strPathName)
@@ -756,15 +725,13 @@ Public Class Form_BoltType
         ListView1.FullRowSelect = True
         '値表示
         Dim items() As String
-        Dim name, pName, strts As String
+        Dim strts As String
         Dim jc, j As Integer
         If Not (data Is Nothing) Then
             jc = data.Length
             For j = 0 To jc - 1
                 strts = data(j)
                 items = Split(strts, vbTab)
-                name = items(0)
-                pName = items(1)
                 ' Items(j) matches the row just added only because the list was cleared first.
                 ListView1.Items.Add(j + 1)
                 ListView1.Items(j).SubItems.Add(items(0))
@@ -833,15 +800,13 @@ Public Class Form_BoltType
         ListView1.FullRowSelect = True
         '値表示
         Dim items() As String
-        Dim name, pName, strts, cNo As String
+        Dim strts, cNo As String
         Dim jc, j, intC As Integer
         If Not (data Is Nothing) Then
             jc = data.Length
             For j = 0 To jc - 1
                 strts = data(j)
                 items = Split(strts, vbTab)
-                name = items(0)
-                pName = items(1)
                 ' The counter restarts at 1 whenever the group number differs from the previous
                 ' row's. Rows of one group must therefore be adjacent, as Button3_Click produces
                 ' them.
@@ -885,15 +850,13 @@ Public Class Form_BoltType
         ListView1.FullRowSelect = True
         '値表示
         Dim items() As String
-        Dim name, pName, strts As String
+        Dim strts As String
         Dim jc, j As Integer
         If Not (data Is Nothing) Then
             jc = data.Length
             For j = 0 To jc - 1
                 strts = data(j)
                 items = Split(strts, vbTab)
-                name = items(0)
-                pName = items(1)
                 ListView1.Items.Add(j + 1)
                 ListView1.Items(j).SubItems.Add(items(0))
                 ListView1.Items(j).SubItems.Add(items(1))

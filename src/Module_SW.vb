@@ -199,11 +199,9 @@ Module Module_SW
         Dim nFeats As Integer
         Dim n As Integer
         Dim pFeats As Object = Nothing
-        Dim fName As String
         Dim fType As String
         Dim ft As Feature
         Dim oFM As FeatureManager = Nothing
-        Dim oFt As Feature = Nothing
         Dim oSubFt As Feature = Nothing
 
 
@@ -218,10 +216,7 @@ Module Module_SW
                 For n = 0 To nFeats - 1
 
                     ft = pFeats(n)
-                    fName = ft.Name
                     If ft.IsSuppressed = False Then
-                        fType = ft.GetTypeName
-
                         oSubFt = ft.GetFirstSubFeature
 
                         Do While Not oSubFt Is Nothing
@@ -243,7 +238,6 @@ Module Module_SW
         Finally
             pFeats = Nothing
             oSubFt = Nothing
-            oFt = Nothing
             oFM = Nothing
         End Try
 
@@ -259,7 +253,6 @@ Module Module_SW
         Dim resArr() As Object = Nothing
         Dim oRevAxis As RefAxis
         Dim pFeats = Nothing
-        Dim fName As String
         Dim fType As String
         Dim oRevData As RevolveFeatureData2
         Dim ft As Feature
@@ -284,7 +277,6 @@ Module Module_SW
             For n = 0 To nFeats - 1
 
                 ft = pFeats(n)
-                fName = ft.Name
                 If ft.IsSuppressed = False Then
                     fType = ft.GetTypeName
                     Select Case fType
@@ -345,7 +337,6 @@ Module Module_SW
         Dim nFeats As Integer
         Dim Count As Integer = 0
         Dim pFeats = Nothing
-        Dim fName As String
         Dim fType As String
         Dim ft As Feature
         Dim oFM As FeatureManager
@@ -359,7 +350,6 @@ Module Module_SW
             For n = 0 To nFeats - 1
 
                 ft = pFeats(n)
-                fName = ft.Name
                 If ft.IsSuppressed = False Then
                     fType = ft.GetTypeName
                     Select Case fType
@@ -409,7 +399,6 @@ Module Module_SW
         Dim Count As Integer = 0
 
         Dim pFeats = Nothing
-        Dim fName As String
         Dim fType As String
         Dim ft As Feature
         Dim oFM As FeatureManager
@@ -442,7 +431,6 @@ Module Module_SW
             For n = 0 To nFeats - 1
 
                 ft = pFeats(n)
-                fName = ft.Name
                 If ft.IsSuppressed = False Then
                     fType = ft.GetTypeName
                     Select Case fType
@@ -526,8 +514,6 @@ Module Module_SW
                                         oPointD(4, Count) = yVec
                                         oPointD(5, Count) = zVec
 
-                                        fName = ft.Name
-
                                         Count = Count + 1
                                     Next
 
@@ -604,7 +590,6 @@ Module Module_SW
     Public Function GetHWizPoint(swapp As SldWorks, oComp As Component2, ByRef Data() As String, ByRef oPointD(,) As Object) As Integer
         Dim Count As Integer = 0
         Dim ft As Feature
-        Dim fName As String
         Dim fType As String
         Dim strData As String
         Dim swWHoleFeatData As WizardHoleFeatureData2
@@ -704,8 +689,6 @@ Module Module_SW
                                     oPointD(4, Count) = yVec
                                     oPointD(5, Count) = zVec
 
-                                    fName = ft.Name
-
                                     Count = Count + 1
                                 Next
 
@@ -738,7 +721,6 @@ Module Module_SW
         Dim iType As Integer
         Dim ArrReturn(2) As Object
         Dim ii As Integer
-        Dim jj As Integer
         Dim swRel As SketchRelation
         Dim swEntity As Object
         Dim swSketchArc As SketchArc
@@ -756,12 +738,10 @@ Module Module_SW
                 oType = swRel.GetEntitiesType()
                 If Not oData Is Nothing Then
                     ii = -1
-                    jj = 0
                     For Each swEntity In oData
                         ii = ii + 1
                         iType = oType(ii)
                         If iType = swSketchRelationEntityTypes_e.swSketchRelationEntityType_Plane Then
-                            jj = jj + 1
                             Dim swFace As Face2 = swEntity
                             Dim NormVector As Object
 
@@ -772,7 +752,6 @@ Module Module_SW
                             ArrReturn(2) = NormVector(2)
                             Return ArrReturn
                         ElseIf iType = swSketchRelationEntityTypes_e.swSketchRelationEntityType_Point Then
-                            jj = jj + 1
                             swSketchPoint = swEntity
                             swSketch = swSketchPoint.GetSketch()
                             ' GetSketchNormal always returns an array, never Nothing, so the first
@@ -785,8 +764,6 @@ Module Module_SW
                             End If
 
                         ElseIf iType = swSketchRelationEntityTypes_e.swSketchRelationEntityType_Line Then
-                            jj = jj + 1
-
                             swSketchLine = swEntity
                             swSketch = swSketchLine.GetSketch()
                             ArrReturn = GetSketchNormal(swapp, swSketch)
@@ -794,8 +771,6 @@ Module Module_SW
                                 Return ArrReturn
                             End If
                         ElseIf iType = swSketchRelationEntityTypes_e.swSketchRelationEntityType_Arc Then
-                            jj = jj + 1
-
                             swSketchArc = swEntity
                             swSketch = swSketchArc.GetSketch()
                             ArrReturn = GetSketchNormal(swapp, swSketch)
@@ -804,8 +779,6 @@ Module Module_SW
                             End If
 
                         ElseIf iType = swSketchRelationEntityTypes_e.swSketchRelationEntityType_Spline Then
-                            jj = jj + 1
-
                             swSketchSpline = swEntity
                             swSketch = swSketchSpline.GetSketch()
                             ArrReturn = GetSketchNormal(swapp, swSketch)
@@ -828,7 +801,6 @@ Module Module_SW
     ''' are empty.
     ''' </summary>
     Public Function GetSketchNormal(swapp As SldWorks, swSketch As Sketch) As Object()
-        Dim pFace As Object
         Dim NormalVector As Object
         Dim Res(2) As Object
         Dim reftype As Integer
@@ -838,7 +810,6 @@ Module Module_SW
         If reftype = 2 Then
             Dim swfaceObj As Face2 = swRefEntity
 
-            pFace = swfaceObj.Normal
             NormalVector = swfaceObj.Normal
 
             Res(0) = NormalVector(0)
@@ -925,7 +896,7 @@ Module Module_SW
         Dim Count As Integer
         Dim xpp, ypp, zpp, dirx, diry, dirz As Double
         Dim xppt, yppt, zppt, diffMm As Double
-        Dim RemX, RemY As Object
+        Dim RemX As Object
         Dim RemZ As Double
 
         Dim oResult() As Integer = Nothing
@@ -954,7 +925,6 @@ Module Module_SW
             ' RemX is the unit bisector of OrgP and the hole direction. The test compares VecP's
             ' distance to that bisector with VecP's distance to OrgP.
             RemX = GetVecPoint(OrgP(0), OrgP(1), OrgP(2), dirx, diry, dirz)
-            RemY = GetOrgPoint(VecP(0), VecP(1), VecP(2), RemX(0), RemX(1), RemX(2))
             RemZ = GetDistans(VecP(0), VecP(1), VecP(2), RemX(0), RemX(1), RemX(2))
             res_dis = GetDistans(VecP(0), VecP(1), VecP(2), OrgP(0), OrgP(1), OrgP(2))
 
@@ -1037,7 +1007,7 @@ Module Module_SW
 
         BoxSize = CDbl(oBox(6))
 
-        res_dis = CDbl(GetDistans(CDbl(oBox(0)), CDbl(oBox(1)), CDbl(oBox(2)), CDbl(oPointx), CDbl(oPointy), CDbl(oPointz)))
+        res_dis = GetDistans(CDbl(oBox(0)), CDbl(oBox(1)), CDbl(oBox(2)), CDbl(oPointx), CDbl(oPointy), CDbl(oPointz))
 
         If res_dis < (BoxSize + spImp) Then
             'Accept Part

@@ -100,12 +100,9 @@ Partial Public Class SwAddin
             openDocs.Keys.CopyTo(key, 0)
             Dim de As DocumentEventHandler
             For Each nKey In key
-                Dim modelDoc As ModelDoc2
-                modelDoc = CType(nKey, ModelDoc2)
                 de = CType(openDocs(nKey), DocumentEventHandler)
                 de.DetachEventHandlers() 'Release SW event hooks
                 de = Nothing
-                modelDoc = Nothing
             Next
         End If
     End Sub
@@ -138,11 +135,8 @@ Partial Public Class SwAddin
     ''' This only drops the map entry. The handler's event hooks are not detached here.
     ''' </summary>
     Sub DetachModelEventHandler(ByVal modDoc As ModelDoc2)
-        Dim docHandler As DocumentEventHandler
-        docHandler = CType(openDocs(modDoc), DocumentEventHandler)
         openDocs.Remove(modDoc)
         modDoc = Nothing
-        docHandler = Nothing
     End Sub
 
 #End Region
